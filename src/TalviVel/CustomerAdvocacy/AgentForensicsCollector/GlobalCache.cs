@@ -419,7 +419,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
         }
         #endregion
 
-        public Business_Object.VELDANIAEnum.CancelReason CancelReason { get; set; }
+        public VELDANIAEnum.CancelReason CancelReason { get; set; }
         /// <summary>
         /// Converts GB to bytes; kMinFreeSpace = 1 gives 1,073,741,824. The 1024L literals keep the
         /// product in long and avoid int overflow.

@@ -50,7 +50,6 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
                 if (so.collectVVC) GlobalCache.Instance.Logger.Info("        VVC Files");
                 if (so.collectVPR) GlobalCache.Instance.Logger.Info("        VPR Files");
                 if (so.collectVPB) GlobalCache.Instance.Logger.Info("        VPB Files");
-                if (so.collectVPR) GlobalCache.Instance.Logger.Info("        VPR Files");
                 if (so.collectALT) GlobalCache.Instance.Logger.Info("        ALT Files");
                 if (so.collectAgentServiceLog) GlobalCache.Instance.Logger.Info("        BUAgent/VVAgent services logs");
                 if (so.collectTaskLog) GlobalCache.Instance.Logger.Info("        Task logs");

@@ -1,0 +1,72 @@
+Namespace VELDANIA
+''' <summary>
+''' Workout window. Me.Tag holds the chosen workout file's path, which Form4 reads to save and
+''' clear rounds; Add Round and Modify Round open Form4 for the round number given here.
+''' </summary>
+Public Class Form3
+
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        If OpenFileDialog1.ShowDialog(Me) = DialogResult.OK Then
+            TextBox1.Text = OpenFileDialog1.FileName
+        End If
+    End Sub
+
+    Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox1.TextChanged
+        Me.Tag = TextBox1.Text.Trim
+    End Sub
+
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+        Show_Round("")
+    End Sub
+
+    ''' <summary>
+    ''' Reads this round's section from the workout file and puts its strikes into Form4's list,
+    ''' a separator after each combo, then opens Form4 to replace the section.
+    ''' </summary>
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        Dim n_file As Integer
+        Dim sLine As String
+        Dim sMoves As String = Nothing
+        Dim the_key As String = "WDSR" & Trim(TextBox2.Text) & "S"
+
+        If Me.Tag <> "" AndAlso My.Computer.FileSystem.FileExists(Me.Tag) Then
+            n_file = FreeFile()
+            FileOpen(n_file, Me.Tag, OpenMode.Input)
+            Do While EOF(n_file) <> True
+                sLine = Replace(LineInput(n_file), Chr(34), "")
+                If sLine = the_key And EOF(n_file) <> True Then
+                    sMoves = Replace(LineInput(n_file), Chr(34), "")
+                    Exit Do
+                End If
+            Loop
+            FileClose(n_file)
+        End If
+
+        If sMoves Is Nothing Then
+            MsgBox("Round " & Trim(TextBox2.Text) & " is not in the workout file !!")
+            Exit Sub
+        End If
+
+        For Each sCode As String In Split(sMoves, "@")
+            If sCode <> "" Then
+                Form4.ListBox1.Items.Add(decod_it("@" & Replace(sCode, "#", "")))
+                If InStr(sCode, "#") > 0 Then
+                    Form4.ListBox1.Items.Add("==================================")
+                End If
+            End If
+        Next
+
+        ' The list already holds its separators, so Form4's encoding on showing adds none.
+        b_flag_1 = True
+        Show_Round("MOD")
+    End Sub
+
+    Private Sub Show_Round(ByVal s_mode As String)
+        b_flag_3 = False
+        Form4.Tag = s_mode
+        Form4.TextBox1.Text = Trim(TextBox2.Text)
+        Form4.ShowDialog(Me)
+    End Sub
+
+End Class
+End Namespace
