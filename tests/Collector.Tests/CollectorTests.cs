@@ -1,0 +1,89 @@
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using VELDANIA;
+using Xunit;
+
+namespace Collector.Tests
+{
+    public class CollectorTests
+    {
+        public CollectorTests()
+        {
+            Assert.NotNull(Agent.Dir);
+        }
+
+        [Fact]
+        public void C2_Bundled_Libraries_Are_Written_Beside_The_Program_When_Missing()
+        {
+            string former = Directory.GetCurrentDirectory();
+            Directory.SetCurrentDirectory(Agent.Temp());
+            try
+            {
+                new TalviVelAgentForensicsCollector().Dispose();
+                foreach (string library in new[] { "NLog", "DotNetZip", "Renci.SshNet" })
+                {
+                    Assert.Equal(File.ReadAllBytes(Assembly.Load(library).Location), File.ReadAllBytes(library + ".dll"));
+                }
+            }
+            finally
+            {
+                Directory.SetCurrentDirectory(former);
+            }
+        }
+
+        [Fact]
+        public void C3_Select_Jobs_Offers_The_Agent_Jobs_Keeps_Picks_Ticked_And_Cancel_Picks_None()
+        {
+            var window = new TalviVelAgentForensicsCollector();
+            var offered = new List<string>();
+            var counts = new List<string>();
+            System.Func<bool> count = () => { counts.Add(Driver.Find<Label>(window, "lblJobs").Text); return true; };
+            Driver.Run(window, Driver.PickJobs(window, offered, "btnOK", "Daily").Concat(new[] { count })
+                .Concat(Driver.PickJobs(window, offered, "btnCancel")).Concat(new[] { count }).ToArray());
+            // Global.VVC is no job.
+            Assert.Equal(new[] { "Daily", "Weekly", "Daily+", "Weekly" }, offered);
+            Assert.Equal(new[] { "1 job(s) selected", "0 job(s) selected" }, counts);
+        }
+
+        [Fact]
+        public void C4_C8_C9_C12_A_Picked_Job_Is_Collected_Scrubbed_Logged_And_Zipped()
+        {
+            string custom = Agent.Temp();
+            Agent.Write(custom, "notes.txt", "custom notes");
+            var entries = Driver.Collect(new[] { "Daily" }, new[] { "cbCFG", "cbVVC", "cbTaskLog", "cbAgentServiceLog", "cbScheduleRan" }, custom);
+
+            string log = entries.Single(e => e.Key.EndsWith(".log")).Value;
+            Assert.Equal(new[] { "Agent/BUAgent.XLOG", "Agent/Daily/Daily.CFG", "Agent/Daily/Daily.VVC", "Agent/Daily/Daily.XLOG", "Agent/Schedule.ran", "Custom/" + Path.GetFileName(custom) + "/notes.txt" },
+                entries.Keys.Where(k => !k.EndsWith(".log")).OrderBy(k => k, System.StringComparer.Ordinal));
+            Assert.Equal("\"Password$\": \"This string was removed by VELDANIA\"", entries["Agent/Daily/Daily.CFG"].Trim());
+            Assert.Equal("Notify = \"This email address was removed by VELDANIA\"\nEnc_Password = This password was removed by VELDANIA\"", entries["Agent/Daily/Daily.VVC"].Trim().Replace("\r", ""));
+            Assert.Contains("    Daily", log);
+            Assert.Contains("        CFG Files", log);
+            Assert.Contains("        " + custom, log);
+            Assert.Contains("'Job Daily files' collected successfully", log);
+            Assert.Contains("Forensics collection completed!", log);
+            Assert.StartsWith("Forensics collected to ", Driver.Messages.Single());
+        }
+
+        [Fact]
+        public void C5_The_Entire_Agent_Folder_Is_Collected()
+        {
+            var entries = Driver.Collect(new string[0], new[] { "cbEntireAgentFolder", "cbCFG" });
+            Assert.Equal("Weekly task log", entries["Agent/Weekly/Weekly.XLOG"].Trim());
+            Assert.Contains("Agent/Global.VVC", entries.Keys);
+            Assert.DoesNotContain(Agent.CfgHash, entries["Agent/Daily.CFG"]);
+            Assert.DoesNotContain("CFG Files", entries.Single(e => e.Key.EndsWith(".log")).Value);
+        }
+
+        [Fact]
+        public void C11_A_Cancelled_Collection_Logs_The_Cancel_And_Still_Zips()
+        {
+            var entries = Driver.Collect(new[] { "Daily" }, new[] { "cbEntireAgentFolder" }, cancel: true);
+            Assert.Contains("Forensics collection has been cancelled.", entries.Single(e => e.Key.EndsWith(".log")).Value);
+            Assert.StartsWith("The collection was stopped", Driver.Messages.Single());
+        }
+    }
+}
