@@ -16,7 +16,7 @@ Public Class Form3
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Show_Round("")
+        Show_Round(New Form4, "")
     End Sub
 
     ''' <summary>
@@ -28,6 +28,7 @@ Public Class Form3
         Dim sLine As String
         Dim sMoves As String = Nothing
         Dim the_key As String = "WDSR" & Trim(TextBox2.Text) & "S"
+        Dim round As New Form4
 
         If Me.Tag <> "" AndAlso My.Computer.FileSystem.FileExists(Me.Tag) Then
             n_file = FreeFile()
@@ -49,23 +50,27 @@ Public Class Form3
 
         For Each sCode As String In Split(sMoves, "@")
             If sCode <> "" Then
-                Form4.ListBox1.Items.Add(decod_it("@" & Replace(sCode, "#", "")))
+                round.ListBox1.Items.Add(decod_it("@" & Replace(sCode, "#", "")))
                 If InStr(sCode, "#") > 0 Then
-                    Form4.ListBox1.Items.Add("==================================")
+                    round.ListBox1.Items.Add("==================================")
                 End If
             End If
         Next
 
         ' The list already holds its separators, so Form4's encoding on showing adds none.
         b_flag_1 = True
-        Show_Round("MOD")
+        Show_Round(round, "MOD")
     End Sub
 
-    Private Sub Show_Round(ByVal s_mode As String)
+    ''' <summary>
+    ''' Each round is defined in a new Form4, which encodes its list when it is first shown.
+    ''' </summary>
+    Private Sub Show_Round(ByVal round As Form4, ByVal s_mode As String)
         b_flag_3 = False
-        Form4.Tag = s_mode
-        Form4.TextBox1.Text = Trim(TextBox2.Text)
-        Form4.ShowDialog(Me)
+        round.Tag = s_mode
+        round.TextBox1.Text = Trim(TextBox2.Text)
+        round.ShowDialog()
+        round.Dispose()
     End Sub
 
 End Class

@@ -1,8 +1,12 @@
+using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
+using Microsoft.Win32;
+using TalviVel.CustomerAdvocacy.AgentForensicsCollector;
 using VELDANIA;
 using Xunit;
 
@@ -19,7 +23,7 @@ namespace Collector.Tests
         public void C2_Bundled_Libraries_Are_Written_Beside_The_Program_When_Missing()
         {
             string former = Directory.GetCurrentDirectory();
-            Directory.SetCurrentDirectory(Agent.Temp());
+            Directory.SetCurrentDirectory(Driver.Temp());
             try
             {
                 new TalviVelAgentForensicsCollector().Dispose();
@@ -40,7 +44,7 @@ namespace Collector.Tests
             var window = new TalviVelAgentForensicsCollector();
             var offered = new List<string>();
             var counts = new List<string>();
-            System.Func<bool> count = () => { counts.Add(Driver.Find<Label>(window, "lblJobs").Text); return true; };
+            Func<bool> count = () => { counts.Add(Driver.Find<Label>(window, "lblJobs").Text); return true; };
             Driver.Run(window, Driver.PickJobs(window, offered, "btnOK", "Daily").Concat(new[] { count })
                 .Concat(Driver.PickJobs(window, offered, "btnCancel")).Concat(new[] { count }).ToArray());
             // Global.VVC is no job.
@@ -51,13 +55,13 @@ namespace Collector.Tests
         [Fact]
         public void C4_C8_C9_C12_A_Picked_Job_Is_Collected_Scrubbed_Logged_And_Zipped()
         {
-            string custom = Agent.Temp();
-            Agent.Write(custom, "notes.txt", "custom notes");
+            string custom = Driver.Temp();
+            Driver.Write(custom, "notes.txt", "custom notes");
             var entries = Driver.Collect(new[] { "Daily" }, new[] { "cbCFG", "cbVVC", "cbTaskLog", "cbAgentServiceLog", "cbScheduleRan" }, custom);
 
             string log = entries.Single(e => e.Key.EndsWith(".log")).Value;
             Assert.Equal(new[] { "Agent/BUAgent.XLOG", "Agent/Daily/Daily.CFG", "Agent/Daily/Daily.VVC", "Agent/Daily/Daily.XLOG", "Agent/Schedule.ran", "Custom/" + Path.GetFileName(custom) + "/notes.txt" },
-                entries.Keys.Where(k => !k.EndsWith(".log")).OrderBy(k => k, System.StringComparer.Ordinal));
+                entries.Keys.Where(k => !k.EndsWith(".log")).OrderBy(k => k, StringComparer.Ordinal));
             Assert.Equal("\"Password$\": \"This string was removed by VELDANIA\"", entries["Agent/Daily/Daily.CFG"].Trim());
             Assert.Equal("Notify = \"This email address was removed by VELDANIA\"\nEnc_Password = This password was removed by VELDANIA\"", entries["Agent/Daily/Daily.VVC"].Trim().Replace("\r", ""));
             Assert.Contains("    Daily", log);
@@ -65,7 +69,8 @@ namespace Collector.Tests
             Assert.Contains("        " + custom, log);
             Assert.Contains("'Job Daily files' collected successfully", log);
             Assert.Contains("Forensics collection completed!", log);
-            Assert.StartsWith("Forensics collected to ", Driver.Messages.Single());
+            Assert.Equal("Forensics collected to " + Driver.LastZip, Driver.Messages.Single());
+            Assert.Matches(@"^VELDANIA-T1-.+-\d{4}(-\d\d){5}-\d{3}\.zip$", Path.GetFileName(Driver.LastZip));
         }
 
         [Fact]
@@ -84,6 +89,51 @@ namespace Collector.Tests
             var entries = Driver.Collect(new[] { "Daily" }, new[] { "cbEntireAgentFolder" }, cancel: true);
             Assert.Contains("Forensics collection has been cancelled.", entries.Single(e => e.Key.EndsWith(".log")).Value);
             Assert.StartsWith("The collection was stopped", Driver.Messages.Single());
+        }
+
+        [Fact]
+        public void C7_Sql_Error_Logs_Of_Registered_Instances_Are_Collected()
+        {
+            var entries = Driver.Collect(new string[0], new[] { "cbSqlErrorLog" });
+            Assert.Equal("SQL Server is starting", entries["Plugins/SQL/MSSQL15.VELDANIA/ERRORLOG"]);
+            Assert.Equal("SQL Server was stopped", entries["Plugins/SQL/MSSQL15.VELDANIA/ERRORLOG.1"]);
+        }
+
+        [Fact]
+        public void C7_A_Hyper_V_Host_Has_No_Jobs_Takes_The_Short_Folder_Name_And_Collects_Its_Folder()
+        {
+            string hostDir = Driver.Temp();
+            Driver.Write(hostDir, "HyperVAgent.XLOG", "host log");
+            using (RegistryKey key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\TalviVel\InfoStage\Hyper-V Agent Host"))
+                key.SetValue("InstallDir", hostDir);
+            // A new domain has a new GlobalCache, which finds the Hyper-V host.
+            AppDomain domain = AppDomain.CreateDomain("Hyper-V host", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                domain.DoCallBack(CollectOnHyperVHost);
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+                Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\TalviVel\InfoStage\Hyper-V Agent Host");
+            }
+        }
+
+        private static void CollectOnHyperVHost()
+        {
+            Assert.Null(GlobalCache.Instance.AllJobs);
+            var entries = Driver.Collect(new string[0], new[] { "cbHyperVhost" });
+            Assert.Equal("host log", entries["Plugins/HyperVHost/HyperVAgent.XLOG"].Trim());
+            Assert.Matches(@"^VELDANIA-T1-" + Regex.Escape(EnvHelper.getHostName().Split('.')[0]) + @"(-\d\d){5}\.zip$", Path.GetFileName(Driver.LastZip));
+        }
+
+        [Fact]
+        public void C13_The_Zip_Arrives_On_The_Upload_Server()
+        {
+            Driver.Collect(new[] { "Weekly" }, new[] { "cbVVC", "cbUpload" });
+            Assert.EndsWith("The zip was uploaded to TalviVel.", Driver.Messages.Single());
+            // The stand-in's account sees /srv/forensics-upload as its root.
+            Assert.Equal(File.ReadAllBytes(Driver.LastZip), File.ReadAllBytes("/srv/forensics-upload/TalviVelVELDANIA/" + Path.GetFileName(Driver.LastZip)));
         }
     }
 }

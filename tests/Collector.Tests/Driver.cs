@@ -15,7 +15,8 @@ namespace Collector.Tests
 {
     /// <summary>
     /// A temporary agent folder with the jobs Daily and Weekly, registered as the agent's
-    /// ClientDataDir for the test run; the former value is put back when the run ends.
+    /// ClientDataDir for the test run, and two SQL Server instances; the former registry values
+    /// are put back when the run ends.
     /// </summary>
     internal static class Agent
     {
@@ -23,24 +24,55 @@ namespace Collector.Tests
         public const string Email = "ops.admin@example.com";
         public static readonly string VvcHash = new string('A', 64);
         public static readonly string CfgHash = new string('b', 309);
+        public const string SqlKey = @"HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Microsoft SQL Server\";
+        public static string SqlErrorLog;
         public static readonly string Dir = Create();
 
         private static string Create()
         {
-            string dir = Temp();
-            Write(dir, "Global.VVC", "[Global]");
-            Write(dir, "Daily.VVC", "Notify = " + Email + "\nEnc_Password = " + VvcHash);
-            Write(dir, "Daily.CFG", "\"Password$\": \"" + CfgHash + "\"");
-            Write(dir, "Daily/Daily.XLOG", "Daily task log");
-            Write(dir, "Weekly.VVC", "Weekly");
-            Write(dir, "Weekly/Weekly.XLOG", "Weekly task log");
-            Write(dir, "BUAgent.XLOG", "service log");
-            Write(dir, "Schedule.ran", "ran");
+            string dir = Driver.Temp();
+            Driver.Write(dir, "Global.VVC", "[Global]");
+            Driver.Write(dir, "Daily.VVC", "Notify = " + Email + "\nEnc_Password = " + VvcHash);
+            Driver.Write(dir, "Daily.CFG", "\"Password$\": \"" + CfgHash + "\"");
+            Driver.Write(dir, "Daily/Daily.XLOG", "Daily task log");
+            Driver.Write(dir, "Weekly.VVC", "Weekly");
+            Driver.Write(dir, "Weekly/Weekly.XLOG", "Weekly task log");
+            Driver.Write(dir, "BUAgent.XLOG", "service log");
+            Driver.Write(dir, "Schedule.ran", "ran");
+            // Two SQL Server instances, one of them with an error log.
+            SqlErrorLog = Driver.Write(Driver.Temp(), "ERRORLOG", "SQL Server is starting");
+            Driver.Write(Path.GetDirectoryName(SqlErrorLog), "ERRORLOG.1", "SQL Server was stopped");
+            Registry.SetValue(SqlKey + @"Instance Names\SQL", "VELDANIA", "MSSQL15.VELDANIA");
+            Registry.SetValue(SqlKey + @"Instance Names\SQL", "VELDANIANOLOG", "MSSQL15.VELDANIANOLOG");
+            Registry.SetValue(SqlKey + @"MSSQL15.VELDANIA\MSSQLServer\Parameters", "SQLArg0", "-dmaster.mdf");
+            Registry.SetValue(SqlKey + @"MSSQL15.VELDANIA\MSSQLServer\Parameters", "SQLArg1", "-E" + SqlErrorLog);
+            Registry.SetValue(SqlKey + @"MSSQL15.VELDANIANOLOG\MSSQLServer\Parameters", "SQLArg0", "-dmaster.mdf");
             object former = Registry.GetValue(Key, "ClientDataDir", null);
             Registry.SetValue(Key, "ClientDataDir", dir);
-            AppDomain.CurrentDomain.DomainUnload += (s, e) => Registry.SetValue(Key, "ClientDataDir", former ?? string.Empty);
+            AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+            {
+                Registry.SetValue(Key, "ClientDataDir", former ?? string.Empty);
+                using (RegistryKey sql = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server", true))
+                {
+                    sql.OpenSubKey(@"Instance Names\SQL", true).DeleteValue("VELDANIA");
+                    sql.OpenSubKey(@"Instance Names\SQL", true).DeleteValue("VELDANIANOLOG");
+                    sql.DeleteSubKeyTree("MSSQL15.VELDANIA");
+                    sql.DeleteSubKeyTree("MSSQL15.VELDANIANOLOG");
+                }
+            };
             return dir;
         }
+    }
+
+    /// <summary>
+    /// Runs the main window as Program does and drives it from two timers: one answers each
+    /// message box with OK, noting its text, the other runs the steps, each until it returns
+    /// true. Once the steps are done, or after 60 seconds, the open windows are closed.
+    /// </summary>
+    internal static class Driver
+    {
+        public static readonly List<string> Messages = new List<string>();
+        public static string LastZip;
 
         public static string Temp()
         {
@@ -56,16 +88,6 @@ namespace Collector.Tests
             File.WriteAllText(file, text);
             return file;
         }
-    }
-
-    /// <summary>
-    /// Runs the main window as Program does and drives it from two timers: one answers each
-    /// message box with OK, noting its text, the other runs the steps, each until it returns
-    /// true. Once the steps are done, or after 60 seconds, the open windows are closed.
-    /// </summary>
-    internal static class Driver
-    {
-        public static readonly List<string> Messages = new List<string>();
 
         public static void Run(Form window, params Func<bool>[] steps)
         {
@@ -105,6 +127,12 @@ namespace Collector.Tests
                 }
                 else if (Application.OpenForms.Count > 0)
                 {
+                    // Mono's loop may not see the main window close while timers still run.
+                    if (Application.OpenForms.Count == 1)
+                    {
+                        stepper.Stop();
+                        answers.Stop();
+                    }
                     Application.OpenForms[Application.OpenForms.Count - 1].Close();
                 }
             };
@@ -152,14 +180,14 @@ namespace Collector.Tests
 
         /// <summary>
         /// Picks the jobs, ticks the options, adds the custom folder, starts a collection into a
-        /// new zip folder (cancelling it at once when asked) and returns the zip's entries by
-        /// their path inside the collection folder.
+        /// new zip folder (cancelling it at once when asked), checks that the zip is all that is
+        /// left there and returns its entries by their path inside the collection folder.
         /// </summary>
         public static Dictionary<string, string> Collect(string[] jobs, string[] options, string customFolder = null, bool cancel = false)
         {
-            string zipFolder = Agent.Temp();
+            string zipFolder = Driver.Temp();
             var window = new TalviVelAgentForensicsCollector();
-            Run(window, PickJobs(window, new List<string>(), "btnOK", jobs).Concat(new Func<bool>[]
+            Run(window, (jobs.Any() ? PickJobs(window, new List<string>(), "btnOK", jobs) : new Func<bool>[0]).Concat(new Func<bool>[]
             {
                 () =>
                 {
@@ -177,10 +205,9 @@ namespace Collector.Tests
                 () => Messages.Any()
             }).ToArray());
 
-            string zipPath = Directory.GetFiles(zipFolder, "*.zip").Single();
-            Assert.Equal(new[] { zipPath }, Directory.GetFileSystemEntries(zipFolder));
-            Assert.Matches(@"^VELDANIA-T1-.+-\d{4}(-\d\d){5}-\d{3}\.zip$", Path.GetFileName(zipPath));
-            using (ZipFile zip = ZipFile.Read(zipPath))
+            LastZip = Directory.GetFiles(zipFolder, "*.zip").Single();
+            Assert.Equal(new[] { LastZip }, Directory.GetFileSystemEntries(zipFolder));
+            using (ZipFile zip = ZipFile.Read(LastZip))
             {
                 return zip.Entries.Where(e => !e.IsDirectory).ToDictionary(
                     e => e.FileName.Substring(e.FileName.IndexOf('/') + 1),

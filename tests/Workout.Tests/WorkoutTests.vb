@@ -20,7 +20,9 @@ Public Class WorkoutTests
                         Click("Form4", "Button2")
                     End Sub,
                     Sub() Choose(wk, "2"),
+                    Sub() my_moves(0) = "",
                     Sub() Open("Form3", "Button3"),
+                    Until(Function() my_moves(0) <> ""),
                     Sub()
                         mod_mode = Application.OpenForms("Form4").Tag
                         shown = Items()
