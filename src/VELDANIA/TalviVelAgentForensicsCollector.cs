@@ -256,13 +256,13 @@ namespace VELDANIA
                     { so.collectDta, "*.DTA" },
                     { so.collectSynch, "*.SYN" }
                 };
+                string[] folderPatterns = jobFolderFiles.Where(f => f.Item1).Select(f => f.Item2).ToArray();
                 foreach (Job job in so.selectedJobs)
                 {
                     string jobDir = string.IsNullOrEmpty(job.VirtualVolume) ? agentDir : Path.Combine(job.VirtualVolume, "TalviVel_Shared");
                     string jobTarget = Path.Combine(agentTarget, job.Name);
                     string[] patterns = jobFiles.Where(f => f.Item1).Select(f => string.Format(f.Item2, job.Name)).ToArray();
                     Collect(string.Format("Job {0} files", job.Name), patterns.Any(), () => EnvHelper.copyDirectory(jobDir, jobTarget, false, patterns));
-                    string[] folderPatterns = jobFolderFiles.Where(f => f.Item1).Select(f => f.Item2).ToArray();
                     Collect(string.Format("Job {0} folder files", job.Name), folderPatterns.Any() && Directory.Exists(Path.Combine(jobDir, job.Name)),
                         () => EnvHelper.copyDirectory(Path.Combine(jobDir, job.Name), jobTarget, false, folderPatterns));
                 }
@@ -350,10 +350,11 @@ namespace VELDANIA
                 return string.Format("Not enough free space to compress the forensics; they are left in {0}", folder);
 
             string fullFolder = Path.GetFullPath(folder);
-            string zipPath = Path.Combine(so.zipFileFolderPath, new DirectoryInfo(fullFolder).Name + ".zip");
+            string folderName = new DirectoryInfo(fullFolder).Name;
+            string zipPath = Path.Combine(so.zipFileFolderPath, folderName + ".zip");
             using (var zip = new ZipFile())
             {
-                zip.AddDirectory(fullFolder, new DirectoryInfo(fullFolder).Name);
+                zip.AddDirectory(fullFolder, folderName);
                 zip.Save(zipPath);
             }
             Directory.Delete(cache.TempLocation, true);
