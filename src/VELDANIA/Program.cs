@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Forms;
+using TalviVel.CustomerAdvocacy.AgentForensicsCollector;
 
 namespace VELDANIA
 {
@@ -11,6 +12,9 @@ namespace VELDANIA
         [STAThread]
         static void Main()
         {
+            EnvHelper.ExtractNLog();
+            EnvHelper.ExtractDotNetZip();
+            EnvHelper.ExtractSshNet();
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
             Application.Run(new TalviVelAgentForensicsCollector());

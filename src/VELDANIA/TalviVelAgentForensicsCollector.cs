@@ -55,10 +55,6 @@ namespace VELDANIA
 
         public TalviVelAgentForensicsCollector()
         {
-            EnvHelper.ExtractNLog();
-            EnvHelper.ExtractDotNetZip();
-            EnvHelper.ExtractSshNet();
-
             InitializeComponent();
 
             lblVersion.Text = string.Format("Version {0}, built {1:yyyy-MM-dd HH:mm}", ApplicationInfoHelper.ExecutingAssemblyVersion, ApplicationInfoHelper.CompileDate);

@@ -1,9 +1,11 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Text.RegularExpressions;
+using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
 using TalviVel.CustomerAdvocacy.AgentForensicsCollector;
@@ -20,21 +22,37 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C2_Bundled_Libraries_Are_Written_Beside_The_Program_When_Missing()
+        public void C2_Started_Alone_The_Program_Writes_Its_Libraries_Beside_Itself_And_Opens()
         {
-            string former = Directory.GetCurrentDirectory();
-            Directory.SetCurrentDirectory(Driver.Temp());
-            try
+            string dir = Driver.Temp();
+            File.Copy(typeof(TalviVelAgentForensicsCollector).Assembly.Location, Path.Combine(dir, "VELDANIA.exe"));
+            var start = Type.GetType("Mono.Runtime") == null ? new ProcessStartInfo(Path.Combine(dir, "VELDANIA.exe")) : new ProcessStartInfo("mono", "VELDANIA.exe");
+            start.WorkingDirectory = dir;
+            start.UseShellExecute = false;
+            string[] libraries = { "NLog", "DotNetZip", "Renci.SshNet" };
+            using (var program = Process.Start(start))
             {
-                new TalviVelAgentForensicsCollector().Dispose();
-                foreach (string library in new[] { "NLog", "DotNetZip", "Renci.SshNet" })
+                try
                 {
-                    Assert.Equal(File.ReadAllBytes(Assembly.Load(library).Location), File.ReadAllBytes(library + ".dll"));
+                    for (int i = 0; i < 600 && !program.HasExited && !libraries.All(l => File.Exists(Path.Combine(dir, l + ".dll"))); i++)
+                    {
+                        Thread.Sleep(100);
+                    }
+                    // Still running once they are written: its window is open.
+                    Thread.Sleep(3000);
+                    Assert.False(program.HasExited);
+                    foreach (string library in libraries)
+                    {
+                        Assert.Equal(File.ReadAllBytes(Assembly.Load(library).Location), File.ReadAllBytes(Path.Combine(dir, library + ".dll")));
+                    }
                 }
-            }
-            finally
-            {
-                Directory.SetCurrentDirectory(former);
+                finally
+                {
+                    if (!program.HasExited)
+                    {
+                        program.Kill();
+                    }
+                }
             }
         }
 
