@@ -66,7 +66,6 @@ Public Class Form3
     ''' Each round is defined in a new Form4, which encodes its list when it is first shown.
     ''' </summary>
     Private Sub Show_Round(ByVal round As Form4, ByVal s_mode As String)
-        b_flag_3 = False
         round.Tag = s_mode
         round.TextBox1.Text = Trim(TextBox2.Text)
         round.ShowDialog()

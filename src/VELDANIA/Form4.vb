@@ -21,6 +21,7 @@ Public Class Form4
         Dim sLine As String
         Dim sTemp As String
         Dim n_ck As Integer
+        Dim b_found As Boolean
 
         sSource1 = ""
         n_file = 0
@@ -31,6 +32,7 @@ Public Class Form4
         the_key = ""
         n_ck = 0
         i = 0
+        b_found = False
 
 
         '// Validations ...
@@ -192,8 +194,8 @@ Public Class Form4
         If Me.Tag = "MOD" Then
             ' The file is rewritten through a temp file. Every line is copied, and at the start
             ' marker the new section is written and the old data and end lines are skipped. This
-            ' assumes each section is exactly three lines. Any Tag other than "" or "MOD" writes
-            ' nothing.
+            ' assumes each section is exactly three lines. A file without the marker gets the new
+            ' section at its end. Any Tag other than "" or "MOD" writes nothing.
             sTemp = "C:\AFCRT\temp.wk"
 
 
@@ -219,8 +221,14 @@ Public Class Form4
                     ' Skip the old data line and the old end marker.
                     sLine = LineInput(n_file)
                     sLine = LineInput(n_file)
+                    b_found = True
                 End If
             Loop
+            If b_found = False Then
+                WriteLine(n_file1, the_key)
+                WriteLine(n_file1, sSource)
+                WriteLine(n_file1, "WDER" & Trim(TextBox1.Text) & "E")
+            End If
             FileClose(n_file)
             FileClose(n_file1)
 
@@ -593,8 +601,8 @@ Public Class Form4
         End If
 
         ' A separator line closes the current combo unless b_flag_1 or b_flag_3 is set. The
-        ' double-click removal sets b_flag_3 so that re-encoding adds no separator. Only b_flag_1
-        ' is reset here, so b_flag_3 stays set after a removal.
+        ' double-click removal sets b_flag_3 so that its re-encoding adds no separator, and clears
+        ' it again afterwards.
         If b_flag_1 = True Or b_flag_3 = True Then
 
         Else
@@ -657,6 +665,7 @@ Public Class Form4
         b_flag_3 = True
         Application.DoEvents()
         Button5_Click(sender, e)
+        b_flag_3 = False
     End Sub
 
     Private Sub ListBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBox1.SelectedIndexChanged

@@ -15,7 +15,7 @@ Public Module Module1
     Public b_flag_1 As Boolean
     Public b_flag_2 As Boolean
     ''' <summary>
-    ''' Set by a removal in Form4, so that re-encoding adds no separator.
+    ''' Set by a removal in Form4 while it re-encodes the list, so that no separator is added.
     ''' </summary>
     Public b_flag_3 As Boolean
 

@@ -80,7 +80,7 @@ Public Class WorkoutTests
 
     <Fact>
     Public Sub W4_Double_Click_Removes_A_Strike_And_Reencodes()
-        Dim shown() As String = Nothing
+        Dim shown() As String = Nothing, after_removal() As String = Nothing
         Run_Program(Sub() Choose(wk, "1"),
                     Sub() Open("Form3", "Button2"),
                     Sub()
@@ -88,11 +88,16 @@ Public Class WorkoutTests
                         Click("Form4", "Button5")
                         Double_Click(1)
                         shown = Items()
+                        Tick(4)
+                        Click("Form4", "Button5")
+                        after_removal = Items()
                         Click("Form4", "Button2")
                     End Sub)
         Assert.Equal({"Jab"}, Messages)
         Assert.Equal({"Cross", "Left Hook", Separator}, shown)
-        Assert.Equal("@1@3#", my_moves(0))
+        ' A combo added after a removal still gets its separator.
+        Assert.Equal({"Cross", "Left Hook", Separator, "Right Hook", Separator}, after_removal)
+        Assert.Equal("@1@3#@4#", my_moves(0))
     End Sub
 
     <Fact>
@@ -114,10 +119,17 @@ Public Class WorkoutTests
                     Sub()
                         Double_Click(2)
                         Click("Form4", "Button1")
+                    End Sub,
+                    Sub() Choose(wk, "5"),
+                    Sub() Open("Form3", "Button3"),
+                    Sub()
+                        ' A modified round saved under a number the file lacks is added.
+                        Box(Of TextBox)("Form4", "TextBox1").Text = "6"
+                        Click("Form4", "Button1")
                     End Sub)
         Assert.Equal(Section(1, "@9#").Concat(Section(3, "@1@2@3#")), added)
-        Assert.Equal(Section(1, "@9#").Concat(Section(3, "@1@2#")).Concat(Section(5, "@4#")), Workout())
-        Assert.Equal({"Save Round 3 ?", "Left Hook", "Save Round 3 ?"}, Messages)
+        Assert.Equal(Section(1, "@9#").Concat(Section(3, "@1@2#")).Concat(Section(5, "@4#")).Concat(Section(6, "@4#")), Workout())
+        Assert.Equal({"Save Round 3 ?", "Left Hook", "Save Round 3 ?", "Save Round 6 ?"}, Messages)
     End Sub
 
     <Fact>
