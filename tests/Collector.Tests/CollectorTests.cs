@@ -152,6 +152,21 @@ namespace Collector.Tests
             Assert.EndsWith("The zip was uploaded to TalviVel.", Driver.Messages.Single());
             // The stand-in's account sees /srv/forensics-upload as its root.
             Assert.Equal(File.ReadAllBytes(Driver.LastZip), File.ReadAllBytes("/srv/forensics-upload/TalviVelVELDANIA/" + Path.GetFileName(Driver.LastZip)));
+
+            // A server that shows another host key gets nothing.
+            FieldInfo hostKey = typeof(FtpHelper).GetField("ftpServerHostKey", BindingFlags.NonPublic | BindingFlags.Static);
+            object pinned = hostKey.GetValue(null);
+            string other = Driver.Write(Driver.Temp(), Guid.NewGuid() + ".zip", "zip");
+            hostKey.SetValue(null, "SHA256:" + new string('A', 43));
+            try
+            {
+                Assert.ThrowsAny<Exception>(() => FtpHelper.uploadToTalviVel(other));
+            }
+            finally
+            {
+                hostKey.SetValue(null, pinned);
+            }
+            Assert.False(File.Exists("/srv/forensics-upload/TalviVelVELDANIA/" + Path.GetFileName(other)));
         }
     }
 }

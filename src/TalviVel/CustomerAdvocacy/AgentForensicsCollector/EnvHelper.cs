@@ -35,13 +35,14 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
         
         /// <summary>
         /// By default forensics folder has restricted premissions, but diskshadow can't create and delete vssbalc.vss there,
-        /// so we need to manually allow there premissions to diskshadow to remove that file
+        /// so we need to manually allow there premissions to diskshadow to remove that file. Diskshadow runs under this
+        /// program's account, so only that account is allowed.
         /// </summary>
         /// <param name="folder"></param>
         public static void allowEveryoneOnFolder(string folder)
         {
-            var everyone = new SecurityIdentifier(WellKnownSidType.WorldSid, null);
-            var fsRule = new FileSystemAccessRule(everyone, FileSystemRights.FullControl, AccessControlType.Allow);
+            var account = WindowsIdentity.GetCurrent().User;
+            var fsRule = new FileSystemAccessRule(account, FileSystemRights.FullControl, AccessControlType.Allow);
             var dirInfo = new DirectoryInfo(folder);
             var directorySecurity = dirInfo.GetAccessControl();
             directorySecurity.AddAccessRule(fsRule);
@@ -163,15 +164,17 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
             pi.UseShellExecute = false;
             pi.RedirectStandardOutput = !string.IsNullOrEmpty(output);// should we need to retrieve standard output?
 
-            Process proc = Process.Start(pi);
-            if (pi.RedirectStandardOutput)
+            using (Process proc = Process.Start(pi))
             {
-                using (StreamWriter sw = new StreamWriter(output))
+                if (pi.RedirectStandardOutput)
                 {
-                    sw.Write(proc.StandardOutput.ReadToEnd());
+                    using (StreamWriter sw = new StreamWriter(output))
+                    {
+                        sw.Write(proc.StandardOutput.ReadToEnd());
+                    }
                 }
+                proc.WaitForExit();
             }
-            proc.WaitForExit();             
         }
        
         /// <summary>

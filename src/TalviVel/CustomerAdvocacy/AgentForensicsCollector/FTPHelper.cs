@@ -1,4 +1,6 @@
+using System;
 using System.IO;
+using System.Security.Cryptography;
 using Renci.SshNet;
 
 namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
@@ -6,10 +8,15 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
     internal class FtpHelper
     {
         /// <summary>
-        /// The remote host, account and folder are fixed here; uploadToTalviVel takes no overrides,
-        /// so a different server needs a change to these fields.
+        /// The remote host, its host key, account and folder are fixed here; uploadToTalviVel takes
+        /// no overrides, so a different server needs a change to these fields.
         /// </summary>
         private static string ftpServer = "sftp.forensics-upload.example";
+        /// <summary>
+        /// SHA256 fingerprint of the server's host key, as ssh-keygen -l shows it. A server with
+        /// another key is refused before the account's password is sent.
+        /// </summary>
+        private static string ftpServerHostKey = "SHA256:pz4r993MWV8mdj1SqZGkMBXSal/NfITw+j6t+K7TRY8";
         private static string ftpServerUserName = "<SFTP_USER>";
         private static string ftpServerPassword = "<SFTP_PASSWORD>";
         private static int defaultSftpPort = 22;                    
@@ -28,7 +35,9 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
             };
 
             using (var sftp = new SftpClient(connectionInfo))
+            using (var sha256 = SHA256.Create())
             {
+                sftp.HostKeyReceived += (sender, e) => e.CanTrust = ftpServerHostKey == "SHA256:" + Convert.ToBase64String(sha256.ComputeHash(e.HostKey)).TrimEnd('=');
                 sftp.Connect();
 
 

@@ -237,9 +237,15 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
                 // most once.
                 if (osArchitecture_ == OSArchitectureType.UNKNOWN)
                 {
-                    String addressWidth = new ManagementObjectSearcher("SELECT * FROM Win32_OperatingSystem").ToString();
-                    // The compared value is the searcher object's ToString(), not a WMI property,
-                    // so any result other than "32" is reported as X64.
+                    String addressWidth = null;
+                    // The processor's AddressWidth is the width the operating system runs at: 32
+                    // on a 32-bit system, even on a 64-bit processor. Anything else counts as X64.
+                    using (var searcher = new ManagementObjectSearcher("SELECT AddressWidth FROM Win32_Processor"))
+                    using (ManagementObjectCollection processors = searcher.Get())
+                    {
+                        foreach (ManagementBaseObject processor in processors)
+                            addressWidth = Convert.ToString(processor["AddressWidth"]);
+                    }
                     if (String.Equals("32", addressWidth, StringComparison.InvariantCultureIgnoreCase))
                     {
                         osArchitecture_ = OSArchitectureType.X86;

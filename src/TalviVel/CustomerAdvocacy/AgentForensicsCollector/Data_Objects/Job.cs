@@ -24,12 +24,12 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Data_Objects
         }
 
         /// <summary>
-        /// Keeps the object-identity hash, so two Jobs that are Equal can hash differently; hashed
-        /// collections may not treat them as duplicates.
+        /// Hashes what Equals compares, so two Jobs that are Equal hash alike.
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return StringComparer.InvariantCultureIgnoreCase.GetHashCode(this.Name ?? string.Empty) ^
+                StringComparer.InvariantCultureIgnoreCase.GetHashCode(this.VirtualVolume ?? string.Empty);
         }
     }
 }

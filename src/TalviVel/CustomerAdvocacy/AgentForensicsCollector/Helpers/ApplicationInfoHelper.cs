@@ -78,9 +78,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
                 .AddSeconds(secondsSince1970);
 
             TimeSpan offsetFromUtc = TimeZone.CurrentTimeZone.GetUtcOffset(retValue);
-            // Only whole hours of the UTC offset are added, so a zone with a fractional offset
-            // such as +05:30 loses its 30 minutes.
-            return retValue.AddHours(offsetFromUtc.Hours);
+            return retValue.Add(offsetFromUtc);
         }
         #endregion
     }

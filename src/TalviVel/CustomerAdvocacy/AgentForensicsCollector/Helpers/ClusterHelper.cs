@@ -19,83 +19,87 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
                 ConnectionOptions connOptions = new ConnectionOptions();
                 ManagementScope scope = new ManagementScope(String.Format(@"\root\{0}", "MSCluster"));
                 scope.Connect();
-                ManagementClass managementClass = new ManagementClass(scope, new ManagementPath("MSCluster_Resource"), null);
-                managementClass.Get();
-                ManagementObjectCollection instances = managementClass.GetInstances();
-                foreach (ManagementBaseObject resource in instances)
+                using (ManagementClass managementClass = new ManagementClass(scope, new ManagementPath("MSCluster_Resource"), null))
                 {
-                    ClusterResource res = new ClusterResource();
-                    foreach (PropertyData property in resource.Properties)
+                    managementClass.Get();
+                    using (ManagementObjectCollection instances = managementClass.GetInstances())
                     {
-                        string strValue = string.Empty;
-                        // Matching is on lowercase names, so the case of WMI property names does
-                        // not matter. Unlisted properties are ignored.
-                        switch (property.Name.ToLower())
+                        foreach (ManagementBaseObject resource in instances)
                         {
-                            case "caption":
-                                res.Caption = GetStrValue(property.Value);
-                                break;
-                            case "coreresource":
-                                res.CoreResource = GetBoolValue(property.Value);
-                                break;
-                            case "description":
-                                res.Description = GetStrValue(property.Value);
-                                break;
-                            case "flags":
-                                res.Flags = GetIntValue(property.Value);
-                                break;
-                            case "id":
-                                res.Id = GetStrValue(property.Value);
-                                break;
-                            case "isclustersharedvolume":
-                                res.IsClusterSharedVolume = GetBoolValue(property.Value);
-                                break;
-                            case "name":
-                                res.Name = GetStrValue(property.Value);
-                                break;
-                            case "ownergroup":
-                                res.OwnerGroup=GetStrValue(property.Value);
-                                break;
-                            case "ownernode":
-                                res.OwnerNode = GetStrValue(property.Value);
-                                break;
-                            case "quorumcapable":
-                                res.QuorumCapable = GetBoolValue(property.Value);
-                                break;
-                            case "registrycheckpoints":
-                                res.RegistryCheckpoints = GetStrArrayValue(property.Value);
-                                break;
-                            case "resourceclass":
-                                EnumHelper.Cluster.ResourceClassEnum resourceClass = EnumHelper.Cluster.ResourceClassEnum.Unknown;
-                                try
+                            ClusterResource res = new ClusterResource();
+                            foreach (PropertyData property in resource.Properties)
+                            {
+                                string strValue = string.Empty;
+                                // Matching is on lowercase names, so the case of WMI property names does
+                                // not matter. Unlisted properties are ignored.
+                                switch (property.Name.ToLower())
                                 {
-                                    // Unparsable values become 0 through GetIntValue rather than
-                                    // Unknown. Casting an int to an enum does not throw, so the
-                                    // catch only covers other exceptions.
-                                    resourceClass = (EnumHelper.Cluster.ResourceClassEnum)GetIntValue(property.Value);
+                                    case "caption":
+                                        res.Caption = GetStrValue(property.Value);
+                                        break;
+                                    case "coreresource":
+                                        res.CoreResource = GetBoolValue(property.Value);
+                                        break;
+                                    case "description":
+                                        res.Description = GetStrValue(property.Value);
+                                        break;
+                                    case "flags":
+                                        res.Flags = GetIntValue(property.Value);
+                                        break;
+                                    case "id":
+                                        res.Id = GetStrValue(property.Value);
+                                        break;
+                                    case "isclustersharedvolume":
+                                        res.IsClusterSharedVolume = GetBoolValue(property.Value);
+                                        break;
+                                    case "name":
+                                        res.Name = GetStrValue(property.Value);
+                                        break;
+                                    case "ownergroup":
+                                        res.OwnerGroup=GetStrValue(property.Value);
+                                        break;
+                                    case "ownernode":
+                                        res.OwnerNode = GetStrValue(property.Value);
+                                        break;
+                                    case "quorumcapable":
+                                        res.QuorumCapable = GetBoolValue(property.Value);
+                                        break;
+                                    case "registrycheckpoints":
+                                        res.RegistryCheckpoints = GetStrArrayValue(property.Value);
+                                        break;
+                                    case "resourceclass":
+                                        EnumHelper.Cluster.ResourceClassEnum resourceClass = EnumHelper.Cluster.ResourceClassEnum.Unknown;
+                                        try
+                                        {
+                                            // Unparsable values become 0 through GetIntValue rather than
+                                            // Unknown. Casting an int to an enum does not throw, so the
+                                            // catch only covers other exceptions.
+                                            resourceClass = (EnumHelper.Cluster.ResourceClassEnum)GetIntValue(property.Value);
+                                        }
+                                        catch { }
+                                        res.ResourceClass = resourceClass;
+                                        break;
+                                    case "status":
+                                        res.Status = GetStrValue(property.Value);
+                                        break;
+                                    case "state":
+                                        EnumHelper.Cluster.StateEnum state = EnumHelper.Cluster.StateEnum.Unknown;
+                                        try
+                                        {
+                                            state = (EnumHelper.Cluster.StateEnum)GetIntValue(property.Value);
+                                        }
+                                        catch { }
+                                        res.State = state;
+                                        break;
+                                    case "type":
+                                        res.Type = GetStrValue(property.Value);
+                                        break;
                                 }
-                                catch { }
-                                res.ResourceClass = resourceClass;
-                                break;
-                            case "status":
-                                res.Status = GetStrValue(property.Value);
-                                break;
-                            case "state":
-                                EnumHelper.Cluster.StateEnum state = EnumHelper.Cluster.StateEnum.Unknown;
-                                try
-                                {
-                                    state = (EnumHelper.Cluster.StateEnum)GetIntValue(property.Value);
-                                }
-                                catch { }
-                                res.State = state;
-                                break;
-                            case "type":
-                                res.Type = GetStrValue(property.Value);
-                                break;
+                            }
+
+                            list.Add(res);
                         }
                     }
-
-                    list.Add(res);
                 }
             }
             catch { }

@@ -25,7 +25,8 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
 
         public static bool IsExchangeInstalled()
         {
-            return Registry.LocalMachine.OpenSubKey(exchangeServerRegistryKey_) != null;
+            using (RegistryKey key = Registry.LocalMachine.OpenSubKey(exchangeServerRegistryKey_))
+                return key != null;
         }
 
         public static int? GetExchangeVersion()
@@ -34,7 +35,9 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
             // Throws a NullReferenceException if the Exchange key is absent, so check
             // IsExchangeInstalled first. Subkey names such as "v14" or "V8" match; "v140" does
             // not.
-            string versionKey = Registry.LocalMachine.OpenSubKey(exchangeServerRegistryKey_).GetSubKeyNames().FirstOrDefault(k => regex.IsMatch(k));
+            string versionKey;
+            using (RegistryKey key = Registry.LocalMachine.OpenSubKey(exchangeServerRegistryKey_))
+                versionKey = key.GetSubKeyNames().FirstOrDefault(k => regex.IsMatch(k));
             if (!string.IsNullOrEmpty(versionKey))
             {
                 // Drops the leading "v"; "v14" becomes 14.

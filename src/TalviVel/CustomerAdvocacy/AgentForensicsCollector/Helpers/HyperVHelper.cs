@@ -15,12 +15,14 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
         {
             // Only the key's presence counts; its values are not read. The key is read from the
             // registry view of this process's bitness.
-            return Registry.LocalMachine.OpenSubKey(HyperVHostRegistryKey_) != null;
+            using (RegistryKey key = Registry.LocalMachine.OpenSubKey(HyperVHostRegistryKey_))
+                return key != null;
         }
 
         public static bool IsHyperVManagementInstalled()
         {
-            return Registry.LocalMachine.OpenSubKey(HyperVManagementRegistryKey_) != null;
+            using (RegistryKey key = Registry.LocalMachine.OpenSubKey(HyperVManagementRegistryKey_))
+                return key != null;
         }
     }
 }
