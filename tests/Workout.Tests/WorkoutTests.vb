@@ -116,12 +116,14 @@ Public Class WorkoutTests
                         File.AppendAllLines(wk, Section(5, "@4#"))
                     End Sub,
                     Sub() Open("Form3", "Button3"),
+                    Until(Function() my_moves(0) <> ""),
                     Sub()
                         Double_Click(2)
                         Click("Form4", "Button1")
                     End Sub,
                     Sub() Choose(wk, "5"),
                     Sub() Open("Form3", "Button3"),
+                    Until(Function() my_moves(0) <> ""),
                     Sub()
                         ' A modified round saved under a number the file lacks is added.
                         Box(Of TextBox)("Form4", "TextBox1").Text = "6"
