@@ -39,7 +39,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
         /// program's account, so only that account is allowed.
         /// </summary>
         /// <param name="folder"></param>
-        public static void allowEveryoneOnFolder(string folder)
+        public static void allowAccountOnFolder(string folder)
         {
             var account = WindowsIdentity.GetCurrent().User;
             var fsRule = new FileSystemAccessRule(account, FileSystemRights.FullControl, AccessControlType.Allow);
@@ -156,7 +156,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
         /// <param name="args"></param>
         public static void RunProcess(string appName, string args, string output = "")
         {
-            EnvHelper.allowEveryoneOnFolder(GlobalCache.Instance.ForensicsFolderPath);
+            EnvHelper.allowAccountOnFolder(GlobalCache.Instance.ForensicsFolderPath);
 
             var pi = new ProcessStartInfo(appName, args);
             pi.CreateNoWindow = true;
