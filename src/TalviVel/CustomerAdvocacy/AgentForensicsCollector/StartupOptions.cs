@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers;
-using EvC = TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers.EnumHelper.Cluster;
 using TalviVel.CustomerAdvocacy.AgentForensicsCollector.Data_Objects;
 
 namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector

@@ -16,7 +16,6 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
             // resources collected so far, possibly none.
             try
             {
-                ConnectionOptions connOptions = new ConnectionOptions();
                 ManagementScope scope = new ManagementScope(String.Format(@"\root\{0}", "MSCluster"));
                 scope.Connect();
                 using (ManagementClass managementClass = new ManagementClass(scope, new ManagementPath("MSCluster_Resource"), null))
@@ -29,7 +28,6 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
                             ClusterResource res = new ClusterResource();
                             foreach (PropertyData property in resource.Properties)
                             {
-                                string strValue = string.Empty;
                                 // Matching is on lowercase names, so the case of WMI property names does
                                 // not matter. Unlisted properties are ignored.
                                 switch (property.Name.ToLower())
