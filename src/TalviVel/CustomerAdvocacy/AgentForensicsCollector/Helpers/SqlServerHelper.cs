@@ -9,7 +9,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
     /// </summary>
     public class SqlServerHelper
     {
-        private static readonly string sqlInstacesRegistryKey_ = @"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL";
+        private static readonly string sqlInstancesRegistryKey_ = @"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL";
         private static readonly string sqlErrorLogRegistryKey_  = @"SOFTWARE\Microsoft\Microsoft SQL Server\{0}\MSSQLServer\Parameters";
         private static readonly string sqlErrorLogPathAttribute = @"-e";
 
@@ -21,7 +21,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
         {
 
              var values = new List<object>();
-             using (RegistryKey key = Registry.LocalMachine.OpenSubKey(sqlInstacesRegistryKey_))
+             using (RegistryKey key = Registry.LocalMachine.OpenSubKey(sqlInstancesRegistryKey_))
              {
                  string[] valueNames = key.GetValueNames();
                  values = valueNames.Select(name => key.GetValue(name)).ToList();
