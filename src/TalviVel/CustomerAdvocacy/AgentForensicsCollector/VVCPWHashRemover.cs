@@ -20,7 +20,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector
                 // or a 2-lines long string, we must be prepared for both
                 string strSanitized = Regex.Replace(strVvcFile, @"(?<=(Enc_Password|Password) *= *)([0-9a-fA-F]{64}|[0-9a-fA-F]{63}""-[\n\r]{1,2}""[0-9a-fA-F])", "This password was removed by VELDANIA\"");
                 // File.WriteAllText will close the handle automatically
-                { File.WriteAllText(VvcFile.FullName, strSanitized); }
+                File.WriteAllText(VvcFile.FullName, strSanitized);
             }
             catch (Exception ex)
             {

@@ -68,7 +68,7 @@ namespace TalviVel.CustomerAdvocacy.AgentForensicsCollector.Helpers
             using (FileStream stream =
                 new FileStream(filePath, FileMode.Open, FileAccess.Read))
             {
-                stream.Read(buffer, 0, 2048);
+                stream.Read(buffer, 0, buffer.Length);
             }
 
             int location = BitConverter.ToInt32(buffer, PeHeaderOffset);
