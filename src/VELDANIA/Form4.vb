@@ -765,12 +765,10 @@ Public Class Form4
     End Sub
 
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
-        Dim total_v As Integer
         Dim pos_v As Integer = 0
 
         Dim pos_v1 As Integer = 0
 
-        Dim g_data As String = ""
         Dim sCad As String = ""
 
         Dim mvz() As String
