@@ -58,7 +58,7 @@ Public Class Form3
         Next
 
         ' The list already holds its separators, so Form4's encoding on showing adds none.
-        b_flag_1 = True
+        b_list_filled = True
         Show_Round(round, "MOD")
     End Sub
 

@@ -600,16 +600,16 @@ Public Class Form4
             sSource = sSource + "@18"
         End If
 
-        ' A separator line closes the current combo unless b_flag_1 or b_flag_3 is set. The
-        ' double-click removal sets b_flag_3 so that its re-encoding adds no separator, and clears
+        ' A separator line closes the current combo unless b_list_filled or b_removing is set. The
+        ' double-click removal sets b_removing so that its re-encoding adds no separator, and clears
         ' it again afterwards.
-        If b_flag_1 = True Or b_flag_3 = True Then
+        If b_list_filled = True Or b_removing = True Then
 
         Else
             ListBox1.Items.Add("==================================")
         End If
 
-        b_flag_1 = False
+        b_list_filled = False
 
         Application.DoEvents()
 
@@ -662,10 +662,10 @@ Public Class Form4
         ListBox1.Items.Remove(ListBox1.SelectedItem)
         Application.DoEvents()
         in_move = 0
-        b_flag_3 = True
+        b_removing = True
         Application.DoEvents()
         Button5_Click(sender, e)
-        b_flag_3 = False
+        b_removing = False
     End Sub
 
     Private Sub ListBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBox1.SelectedIndexChanged
@@ -810,8 +810,8 @@ Public Class Form4
 
     ''' <summary>
     ''' Items already in the list when the form is shown are encoded into my_moves, so Save has
-    ''' something to write without pressing Add Combo. This also appends a separator unless b_flag_1
-    ''' or b_flag_3 is set.
+    ''' something to write without pressing Add Combo. This also appends a separator unless
+    ''' b_list_filled or b_removing is set.
     ''' </summary>
     Private Sub Form4_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         If ListBox1.Items.Count > 0 Then

@@ -12,12 +12,12 @@ Public Module Module1
     ''' <summary>
     ''' Set by the caller that fills Form4's list, so that encoding it adds no separator.
     ''' </summary>
-    Public b_flag_1 As Boolean
+    Public b_list_filled As Boolean
     Public b_flag_2 As Boolean
     ''' <summary>
     ''' Set by a removal in Form4 while it re-encodes the list, so that no separator is added.
     ''' </summary>
-    Public b_flag_3 As Boolean
+    Public b_removing As Boolean
 
     ''' <summary>
     ''' Strike names in the order of their codes: "@1" is the first, as CheckBox1 to CheckBox18
