@@ -22,7 +22,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C2_Started_Alone_The_Program_Writes_Its_Libraries_Beside_Itself_And_Opens()
+        public void Started_Alone_The_Program_Writes_Its_Libraries_Beside_Itself_And_Opens()
         {
             string dir = Driver.Temp();
             File.Copy(typeof(TalviVelAgentForensicsCollector).Assembly.Location, Path.Combine(dir, "VELDANIA.exe"));
@@ -57,7 +57,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C3_Select_Jobs_Offers_The_Agent_Jobs_Keeps_Picks_Ticked_And_Cancel_Picks_None()
+        public void Select_Jobs_Offers_The_Agent_Jobs_Keeps_Picks_Ticked_And_Cancel_Picks_None()
         {
             var window = new TalviVelAgentForensicsCollector();
             var offered = new List<string>();
@@ -71,7 +71,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C4_C8_C9_C12_A_Picked_Job_Is_Collected_Scrubbed_Logged_And_Zipped()
+        public void A_Picked_Job_Is_Collected_Scrubbed_Logged_And_Zipped()
         {
             string custom = Driver.Temp();
             Driver.Write(custom, "notes.txt", "custom notes");
@@ -92,7 +92,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C5_The_Entire_Agent_Folder_Is_Collected()
+        public void The_Entire_Agent_Folder_Is_Collected()
         {
             var entries = Driver.Collect(new string[0], new[] { "cbEntireAgentFolder", "cbCFG" });
             Assert.Equal("Weekly task log", entries["Agent/Weekly/Weekly.XLOG"].Trim());
@@ -102,7 +102,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C11_A_Cancelled_Collection_Logs_The_Cancel_And_Still_Zips()
+        public void A_Cancelled_Collection_Logs_The_Cancel_And_Still_Zips()
         {
             var entries = Driver.Collect(new[] { "Daily" }, new[] { "cbEntireAgentFolder" }, cancel: true);
             Assert.Contains("Forensics collection has been cancelled.", entries.Single(e => e.Key.EndsWith(".log")).Value);
@@ -110,7 +110,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C7_Sql_Error_Logs_Of_Registered_Instances_Are_Collected()
+        public void Sql_Error_Logs_Of_Registered_Instances_Are_Collected()
         {
             var entries = Driver.Collect(new string[0], new[] { "cbSqlErrorLog" });
             Assert.Equal("SQL Server is starting", entries["Plugins/SQL/MSSQL15.VELDANIA/ERRORLOG"]);
@@ -118,7 +118,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C7_A_Hyper_V_Host_Has_No_Jobs_Takes_The_Short_Folder_Name_And_Collects_Its_Folder()
+        public void A_Hyper_V_Host_Has_No_Jobs_Takes_The_Short_Folder_Name_And_Collects_Its_Folder()
         {
             string hostDir = Driver.Temp();
             Driver.Write(hostDir, "HyperVAgent.XLOG", "host log");
@@ -146,7 +146,7 @@ namespace Collector.Tests
         }
 
         [Fact]
-        public void C13_The_Zip_Arrives_On_The_Upload_Server()
+        public void The_Zip_Arrives_On_The_Upload_Server()
         {
             Driver.Collect(new[] { "Weekly" }, new[] { "cbVVC", "cbUpload" });
             Assert.EndsWith("The zip was uploaded to TalviVel.", Driver.Messages.Single());

@@ -8,7 +8,7 @@ Public Class WorkoutTests
     End Function
 
     <Fact>
-    Public Sub W1_Workout_Window_Opens_Round_Definition_To_Add_Or_Modify()
+    Public Sub Workout_Window_Opens_Round_Definition_To_Add_Or_Modify()
         File.WriteAllLines(wk, Section(2, "@1@2#"))
         Dim add_mode As Object = Nothing, add_round As String = "", mod_mode As Object = Nothing
         Dim shown() As String = Nothing
@@ -36,14 +36,14 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W1_Modify_Of_A_Missing_Round_Is_Refused()
+    Public Sub Modify_Of_A_Missing_Round_Is_Refused()
         File.WriteAllLines(wk, Section(2, "@1#"))
         Run_Program(Sub() Choose(wk, "7"), Sub() Click("Form3", "Button3"))
         Assert.Equal({"Round 7 is not in the workout file !!"}, Messages)
     End Sub
 
     <Fact>
-    Public Sub W2_Strike_Boxes_Add_Their_Strikes_And_Untick()
+    Public Sub Strike_Boxes_Add_Their_Strikes_And_Untick()
         Dim after_one() As String = Nothing, after_all() As String = Nothing, ticked As Boolean = True
         Run_Program(Sub() Choose(wk, "1"),
                     Sub() Open("Form3", "Button2"),
@@ -64,7 +64,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W3_Add_Combo_Encodes_The_List_With_A_Separator()
+    Public Sub Add_Combo_Encodes_The_List_With_A_Separator()
         Dim shown() As String = Nothing
         Run_Program(Sub() Choose(wk, "1"),
                     Sub() Open("Form3", "Button2"),
@@ -79,7 +79,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W4_Double_Click_Removes_A_Strike_And_Reencodes()
+    Public Sub Double_Click_Removes_A_Strike_And_Reencodes()
         Dim shown() As String = Nothing, after_removal() As String = Nothing
         Run_Program(Sub() Choose(wk, "1"),
                     Sub() Open("Form3", "Button2"),
@@ -101,7 +101,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W5_Save_Appends_A_New_Round_And_Replaces_A_Modified_One_In_Place()
+    Public Sub Save_Appends_A_New_Round_And_Replaces_A_Modified_One_In_Place()
         File.WriteAllLines(wk, Section(1, "@9#"))
         Dim added() As String = Nothing
         Run_Program(Sub() Choose(wk, "3"),
@@ -135,7 +135,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W5_Save_Refuses_A_Blank_Or_Non_Numeric_Round_And_Add_Combo_An_Empty_List()
+    Public Sub Save_Refuses_A_Blank_Or_Non_Numeric_Round_And_Add_Combo_An_Empty_List()
         Dim still_open As Boolean
         Run_Program(Sub() Choose(wk, ""),
                     Sub() Open("Form3", "Button2"),
@@ -158,7 +158,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W6_Clear_Round_Removes_Its_Section()
+    Public Sub Clear_Round_Removes_Its_Section()
         File.WriteAllLines(wk, Section(1, "@9#").Concat(Section(3, "@1@2#")).Concat(Section(5, "@4#")))
         Run_Program(Sub() Choose(wk, "3"),
                     Sub() Open("Form3", "Button3"),
@@ -168,7 +168,7 @@ Public Class WorkoutTests
     End Sub
 
     <Fact>
-    Public Sub W7_Cancel_Closes_Without_Saving()
+    Public Sub Cancel_Closes_Without_Saving()
         Dim closed As Boolean
         Run_Program(Sub() Choose(wk, "3"),
                     Sub() Open("Form3", "Button2"),
